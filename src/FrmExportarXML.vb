@@ -115,7 +115,8 @@ Public Class FrmExportarXML
                     If Campo("XML_RowOrder") = "S" Then sb.Append(i + 1)
                     sb.Append(Campo("XML_iLin2"))
                     For n As Integer = 1 To iNumC
-                        sb.Append("<" & Campo("C" & n) & ">" & ValorXML(dt.Rows(i)(Campo("C" & n)), Campo("T" & n)) & "</" & Campo("C" & n) & ">")
+                        Dim sCol As String = Campo("C" & n)
+                        sb.Append("<" & sCol & ">" & ValorXML(dt.Rows(i)(sCol), Campo("T" & n)) & "</" & sCol & ">")
                     Next
                     sb.Append(Campo("XML_fLin") & vbCrLf)
                 Next
