@@ -275,12 +275,12 @@ Public Class Cl_Dados_Geral
         Return dt
     End Function
 
-    Public Function LerRegistoLog(ByVal PrxId As Long) As DataTable
+    Public Function LerRegistoLog(ByVal sNomeStored As String, ByVal PrxId As Long) As DataTable
         Dim dt As DataTable
         Dim sSql As String = String.Empty
 
-        ' Filters on Id alone, so rows of every export type that share this Id are returned.
-        sSql = "Select * from isi_TabXML_Log where Id=" & CStr(PrxId) & ""
+        ' Filters on the log's key, the type and the Id.
+        sSql = "Select * from isi_TabXML_Log where TpFich_XML='" & Replace(sNomeStored, "'", "''") & "' and Id=" & CStr(PrxId) & ""
 
         Dim ad As New Geral.AcessoDados
         ad.ConectionString = mySession.ConnectionString.ToString
@@ -306,13 +306,13 @@ Public Class Cl_Dados_Geral
             sSQL = sSQL & "("
             sSQL = sSQL & "'" & Replace(itm("TpFich_XML").ToString, "'", "''") & "' ,"
             sSQL = sSQL & itm("Id") & " ,"
-            ' The invariant yyyy-MM-dd HH:mm:ss form drops fractional seconds.
-            sSQL = sSQL & "'" & Format(itm("Inicio"), "yyyy-MM-dd HH:mm:ss") & "' ,"
+            ' The sortable form (yyyy-MM-ddTHH:mm:ss) reads the same under any date order; it drops fractional seconds.
+            sSQL = sSQL & "'" & Format(itm("Inicio"), "s") & "' ,"
             ' Only Fim may be written as NULL. The other values are always written from the row.
             If IsDBNull(itm("Fim")) Then
                 sSQL = sSQL & "  null ,"
             Else
-                sSQL = sSQL & "'" & Format(itm("Fim"), "yyyy-MM-dd HH:mm:ss") & "' ,"
+                sSQL = sSQL & "'" & Format(itm("Fim"), "s") & "' ,"
             End If
             sSQL = sSQL & "" & itm("NumC") & " ,"
             sSQL = sSQL & "" & itm("NumL") & " ,"

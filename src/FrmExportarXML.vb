@@ -146,7 +146,7 @@ Public Class FrmExportarXML
             Next
             dtLog.Rows.Add(sTipo, iId, dInicio, oFim, iNumC, iNumL, sOk, sMsgErro)
             If Not B.EscreveLog(dtLog) Then MostraAlerta("Não foi possível escrever o log do tipo " & sTipo)
-            dgvLog.DataSource = B.LerRegistoLog(iId)
+            dgvLog.DataSource = B.LerRegistoLog(sTipo, iId)
         Catch ex As Exception
             MostraAlerta(ex.Message)
         End Try

@@ -42,7 +42,7 @@ Public Class TestesDados
         B.CriaTabela_Log()
         Assert.True(B.EscreveLog(LinhaLog("A", 1, DBNull.Value, "")))
         Assert.False(B.EscreveLog(LinhaLog("A", 1, Now, "")))
-        Dim dt As DataTable = B.LerRegistoLog(1)
+        Dim dt As DataTable = B.LerRegistoLog("A", 1)
         Assert.Equal(1, dt.Rows.Count)
         Assert.Equal(DBNull.Value, dt.Rows(0)("Fim"))
         Assert.Equal(New DateTime(2026, 1, 2, 3, 4, 5), dt.Rows(0)("Inicio"))
@@ -68,7 +68,7 @@ Public Class TestesDados
         Executa("INSERT INTO isi_TabXML_Defs (TpFich_XML) VALUES (@p0)", "O'Brien")
         Assert.Equal(1, B.LerStored("O'Brien").Rows.Count)
         Assert.True(B.EscreveLog(LinhaLog("O'Brien", 1, Now, "it's")))
-        Assert.Equal("it's", B.LerRegistoLog(1).Rows(0)("MsgErro"))
+        Assert.Equal("it's", B.LerRegistoLog("O'Brien", 1).Rows(0)("MsgErro"))
         Assert.Equal(1, CInt(B.GetPrxIdLog("O'Brien").Rows(0)("Id")))
     End Sub
 

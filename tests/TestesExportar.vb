@@ -63,6 +63,7 @@ Public Class TestesExportar
         Try
             Using f As FrmExportarXML = AbreForm()
                 DefineArtigos("Artigos", "Select * From Artigos Order By Codigo", "S")
+                Executa("INSERT INTO isi_TabXML_Log (TpFich_XML, Id) VALUES (@p0, @p1)", "Outro", 1)
                 Exporta(f, "Artigos")
                 Assert.False(f.lblAlerta.Visible, f.lblAlerta.Text)
                 Assert.Equal(sEsperado, IO.File.ReadAllText(IO.Path.Combine(sPasta, "Artigos.xml")))
