@@ -58,7 +58,7 @@ Public Class FrmExportarXML
 
     Private Sub MostraAlerta(ByVal sMsg As String)
         lblAlerta.BackColor = myboxAlertBackColor
-        lblAlerta.ForeColor = myboxAlertForekColor
+        lblAlerta.ForeColor = myboxAlertForeColor
         lblAlerta.Text = sMsg
         lblAlerta.Visible = True
     End Sub

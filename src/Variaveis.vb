@@ -9,5 +9,5 @@ Module Variaveis
     ''' Color cannot be Const, so these are fields any code may reassign.
     ''' </summary>
     Public myboxAlertBackColor As Color = Color.FromArgb(0, 115, 198)
-    Public myboxAlertForekColor As Color = Color.White
+    Public myboxAlertForeColor As Color = Color.White
 End Module
