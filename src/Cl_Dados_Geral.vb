@@ -18,7 +18,7 @@ Public Class Cl_Dados_Geral
     ''' Returns True when no base table named sTabela is found and False when one is. Any error also
     ''' returns False, the same answer as a table that already exists.
     ''' </summary>
-    Public Function ExisteTabela(ByVal sTabela As String) As Boolean
+    Public Function NaoExisteTabela(ByVal sTabela As String) As Boolean
         Dim sSQL As String = String.Empty
         Dim dt As DataTable
         Try

@@ -13,12 +13,12 @@ Public Class FrmExportarXML
             Me.Text = sNomeAplicacao & " - " & mySession.Empresa_Uso_Nome
 
             ' Cria as tabelas que faltam, com os valores por omissão
-            If B.ExisteTabela("isi_TabXML_Defs") Then
+            If B.NaoExisteTabela("isi_TabXML_Defs") Then
                 If Not (B.CriaTabela_Defs AndAlso B.Constraint_Defs("XML_RowOrder", "N", 1) AndAlso B.Constraint_Defs("NumC", "0", 2)) Then
                     MostraAlerta("Não foi possível criar a tabela isi_TabXML_Defs")
                 End If
             End If
-            If B.ExisteTabela("isi_TabXML_Log") Then
+            If B.NaoExisteTabela("isi_TabXML_Log") Then
                 If Not (B.CriaTabela_Log AndAlso B.Constraint_Log("OK", "N", 1) AndAlso B.Constraint_Log("NumC", "0", 2) AndAlso B.Constraint_Log("NumL", "0", 2)) Then
                     MostraAlerta("Não foi possível criar a tabela isi_TabXML_Log")
                 End If

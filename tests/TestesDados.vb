@@ -26,14 +26,14 @@ Public Class TestesDados
     End Sub
 
     <Fact>
-    Public Sub ExisteTabela_SemTabelaComTabelaEComErro()
+    Public Sub NaoExisteTabela_SemTabelaComTabelaEComErro()
         Dim B As New Cl_Dados_Geral
-        Assert.True(B.ExisteTabela("isi_TabXML_Log"))
+        Assert.True(B.NaoExisteTabela("isi_TabXML_Log"))
         Assert.True(B.CriaTabela_Log)
-        Assert.False(B.ExisteTabela("isi_TabXML_Log"))
-        Assert.True(B.ExisteTabela("O'Brien"))
+        Assert.False(B.NaoExisteTabela("isi_TabXML_Log"))
+        Assert.True(B.NaoExisteTabela("O'Brien"))
         mySession.ConnectionString = sLigacao & "x"
-        Assert.False(B.ExisteTabela("isi_TabXML_Defs"))
+        Assert.False(B.NaoExisteTabela("isi_TabXML_Defs"))
     End Sub
 
     <Fact>
