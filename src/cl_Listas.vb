@@ -9,7 +9,6 @@ Public Class cl_Listas
         Dim r As Syncfusion.Grouping.Record
         Dim dt As New DataTable
         Dim sRetorno As String = String.Empty
-        Dim sItmLista As String = String.Empty
 
         Dim o As New Geral.Lista
 
